@@ -19,6 +19,7 @@ Module Module_Speech
         If TTS Is Nothing Then Exit Sub
         TTS_Stop()
         TTS.Dispose()
+        TTS = Nothing
     End Sub
     ''' <summary>
     ''' VoiceIndex is 1-based, as listed by TTS_GetInstalledVoices, and clamped to the installed
