@@ -51,8 +51,9 @@ Module Module_Speech
     End Sub
     Friend Sub TTS_Stop()
         TTS.SpeakAsyncCancelAll()
+        TTS.Resume()
         ' Blocks the caller, checking every 10 ms, until the synthesizer reports Ready after
-        ' cancelling queued and current speech.
+        ' cancelling queued and current speech and resuming.
         Do : System.Threading.Thread.Sleep(10)
         Loop While TTS.State <> SynthesizerState.Ready
     End Sub

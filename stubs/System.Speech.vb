@@ -54,7 +54,6 @@ Namespace Global.System.Speech.Synthesis
 
         Public Sub SpeakAsyncCancelAll()
             Cancels += 1
-            IsPaused = False
             Running?.Kill()
         End Sub
 

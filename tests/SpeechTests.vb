@@ -9,7 +9,7 @@ Public Class SpeechTests
     ' Runs the program on these command lines, then "say Hi", and reads the WAV files it leaves.
     Function Run(ByVal ParamArray lines As String()) As Byte()()
         Console.SetIn(New IO.StringReader(String.Join(vbLf, lines.Append("say Hi"))))
-        Module_Main.Main()
+        Task.Run(AddressOf Module_Main.Main).Wait(60000)
         Return IO.Directory.GetFiles(Out).Select(AddressOf IO.File.ReadAllBytes).ToArray()
     End Function
 
