@@ -3,7 +3,7 @@ Module Module_Main
     ' Takes a command a line, such as "voice 2", until the input ends.
     Sub Main()
         TTS_Initialize()
-        Dim line As String = Console.ReadLine()
+        Dim line As String = Console.ReadLine
         Do While line IsNot Nothing
             Dim arg As String = Mid(line, InStr(line & " ", " ") + 1)
             Select Case line.Split(" "c)(0)
@@ -18,7 +18,7 @@ Module Module_Main
                 Case "state" : Console.WriteLine("Ready {0} Speaking {1} Paused {2}",
                     TTS_SynthesizerReady(), TTS_SynthesizerSpeaking(), TTS_SynthesizerPaused())
             End Select
-            line = Console.ReadLine()
+            line = Console.ReadLine
         Loop
         Do While TTS_SynthesizerSpeaking() : System.Threading.Thread.Sleep(10)
         Loop

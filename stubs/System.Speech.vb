@@ -28,7 +28,7 @@ Namespace Global.System.Speech.Synthesis
             Return Process.Start(list).StandardOutput.ReadToEnd.Trim.Split(vbLf).Skip(1).
                 Select(Function(line) line.Split(" "c, StringSplitOptions.RemoveEmptyEntries)).
                 Select(Function(f) New InstalledVoice With {.VoiceInfo = New VoiceInfo With {.Culture = f(1),
-                    .Age = f(2).Split("/"c)(0), .Gender = f(2).Split("/"c)(1), .Name = f(3), .File = f(4)}}).ToList()
+                    .Age = f(2).Split("/"c)(0), .Gender = f(2).Split("/"c)(1), .Name = f(3), .File = f(4)}}).ToList
         End Function
 
         Public Sub SelectVoice(ByVal name As String)

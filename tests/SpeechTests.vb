@@ -1,6 +1,6 @@
 Public Class SpeechTests
 
-    Dim Out As String = IO.Directory.CreateTempSubdirectory().FullName
+    Dim Out As String = IO.Directory.CreateTempSubdirectory.FullName
 
     Sub New()
         Environment.SetEnvironmentVariable("SPEECH_OUT", Out)
@@ -10,7 +10,7 @@ Public Class SpeechTests
     Function Run(ByVal ParamArray lines As String()) As Byte()()
         Console.SetIn(New IO.StringReader(String.Join(vbLf, lines.Append("say Hi"))))
         Task.Run(AddressOf Module_Main.Main).Wait(60000)
-        Return IO.Directory.GetFiles(Out).Select(AddressOf IO.File.ReadAllBytes).ToArray()
+        Return IO.Directory.GetFiles(Out).Select(AddressOf IO.File.ReadAllBytes).ToArray
     End Function
 
     <Fact>
@@ -20,7 +20,7 @@ Public Class SpeechTests
         Dim fast As Byte() = Run("speed 99")(0)
         Assert.True(fast.Length < first.Length)
         Assert.Equal(fast, Run("speed 10")(0))
-        Assert.Equal(0, Run("volume -5")(0).Skip(44).Max())
+        Assert.Equal(0, Run("volume -5")(0).Skip(44).Max)
         Assert.Equal(first, Run()(0))
     End Sub
 
