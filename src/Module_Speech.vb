@@ -66,7 +66,7 @@ Module Module_Speech
 
     Friend Function TTS_GetInstalledVoices() As String
         ' Starts at 1 so the Index column matches what TTS_SelectVoice expects.
-        Dim T As Integer = 1
+        Dim index As Integer = 1
         Dim msg As String = vbCrLf
         msg = msg & "--------------------------------------------------------------" & vbCrLf
         msg = msg & " Index  Name                          Culture  Gender   Age   " & vbCrLf
@@ -74,13 +74,13 @@ Module Module_Speech
         For Each v As InstalledVoice In TTS.GetInstalledVoices
             msg = msg _
                 & " " _
-                & (T.ToString).PadRight(7) _
+                & (index.ToString).PadRight(7) _
                 & (v.VoiceInfo.Name).PadRight(30) _
                 & (v.VoiceInfo.Culture.ToString).PadRight(9) _
                 & (v.VoiceInfo.Gender.ToString).PadRight(9) _
                 & (v.VoiceInfo.Age.ToString) _
                 & vbCrLf
-            T += 1
+            index += 1
         Next
         msg = msg & "--------------------------------------------------------------" & vbCrLf
         Return msg
